@@ -1,5 +1,21 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmMain
     Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
 
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.  
@@ -1265,5 +1281,129 @@ Partial Class frmMain
         Me.ResumeLayout(False)
 
     End Sub
+
+    Friend WithEvents TabPage5 As System.Windows.Forms.TabPage
+    Friend WithEvents lblProfileName As System.Windows.Forms.Label
+    Friend WithEvents btnSelect As System.Windows.Forms.Button
+    Friend WithEvents btnPST As System.Windows.Forms.Button
+    Friend WithEvents TabPage4 As System.Windows.Forms.TabPage
+    Friend WithEvents btnCanse As System.Windows.Forms.Button
+    Friend WithEvents btnSve As System.Windows.Forms.Button
+    Friend WithEvents chkHomeNum As System.Windows.Forms.CheckBox
+    Friend WithEvents chkBusinessNum As System.Windows.Forms.CheckBox
+    Friend WithEvents chkAllNum As System.Windows.Forms.CheckBox
+    Friend WithEvents TabControl4 As System.Windows.Forms.TabControl
+    Friend WithEvents ImageList1 As System.Windows.Forms.ImageList
+    Friend WithEvents Panel4 As System.Windows.Forms.Panel
+    Friend WithEvents Label23 As System.Windows.Forms.Label
+    Friend WithEvents Panel39 As System.Windows.Forms.Panel
+    Friend WithEvents Label24 As System.Windows.Forms.Label
+    Friend WithEvents panel2 As System.Windows.Forms.Panel
+    Friend WithEvents lstConatactDetails As System.Windows.Forms.ListView
+    Friend WithEvents ColumnHeader1 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader2 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader3 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader4 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader5 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader6 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader7 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader8 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader9 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader10 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader11 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader12 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader13 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader14 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ToolStripSeparator12 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator16 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator15 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents tlbPointer0 As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ToolStrip5 As System.Windows.Forms.ToolStrip
+    Friend WithEvents tlbSave As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tlbRemoveSelected As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tlbEmptyList As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tableLayoutPanel3 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents tabPage3 As System.Windows.Forms.TabPage
+    Friend WithEvents tabControl3 As System.Windows.Forms.TabControl
+    Friend WithEvents TabPage7 As System.Windows.Forms.TabPage
+    Friend WithEvents TableLayoutPanel4 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripLabel1 As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents btnPSTSave As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents btnPSTRemove As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents btnPSTEmpty As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents btnFilter As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnRemoveFilter As System.Windows.Forms.ToolStripButton
+    Friend WithEvents NumberslistView As System.Windows.Forms.ListView
+    Friend WithEvents ColumnHeader15 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader16 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents btnStartPST As System.Windows.Forms.Button
+    Friend WithEvents btnStop As System.Windows.Forms.Button
+    Friend WithEvents TreeView1 As System.Windows.Forms.TreeView
+    Friend WithEvents Panel5 As System.Windows.Forms.Panel
+    Friend WithEvents TableLayoutPanel5 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents TabPage6 As System.Windows.Forms.TabPage
+    Friend WithEvents splitContainer1 As System.Windows.Forms.SplitContainer
+    Friend WithEvents tableLayoutPanel2 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents tabControl2 As System.Windows.Forms.TabControl
+    Friend WithEvents tabPage1 As System.Windows.Forms.TabPage
+    Friend WithEvents panel3 As System.Windows.Forms.Panel
+    Friend WithEvents groupBox5 As System.Windows.Forms.GroupBox
+    Friend WithEvents chkOther As System.Windows.Forms.CheckBox
+    Friend WithEvents chkHome As System.Windows.Forms.CheckBox
+    Friend WithEvents chkBusiness As System.Windows.Forms.CheckBox
+    Friend WithEvents groupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents chkJobtitle As System.Windows.Forms.CheckBox
+    Friend WithEvents chkCompany As System.Windows.Forms.CheckBox
+    Friend WithEvents groupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents chkFullName As System.Windows.Forms.CheckBox
+    Friend WithEvents chkFirstName As System.Windows.Forms.CheckBox
+    Friend WithEvents checkBox5 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkLastName As System.Windows.Forms.CheckBox
+    Friend WithEvents chkMiddleName As System.Windows.Forms.CheckBox
+    Friend WithEvents groupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents chkIm As System.Windows.Forms.CheckBox
+    Friend WithEvents chkWeb As System.Windows.Forms.CheckBox
+    Friend WithEvents chkEmail As System.Windows.Forms.CheckBox
+    Friend WithEvents btnExtract As System.Windows.Forms.Button
+    Friend WithEvents groupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents chkHomeFax As System.Windows.Forms.CheckBox
+    Friend WithEvents chkHomePhone As System.Windows.Forms.CheckBox
+    Friend WithEvents chkBsnsFax As System.Windows.Forms.CheckBox
+    Friend WithEvents chkAllPhone As System.Windows.Forms.CheckBox
+    Friend WithEvents chkBsnsPhone As System.Windows.Forms.CheckBox
+    Friend WithEvents tabControl1 As System.Windows.Forms.TabControl
+    Friend WithEvents tabPage2 As System.Windows.Forms.TabPage
+    Friend WithEvents panel1 As System.Windows.Forms.Panel
+    Friend WithEvents TabControl5 As System.Windows.Forms.TabControl
+    Friend WithEvents lblCounter As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents lblFiles As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents lblStatus As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ToolStrip7 As System.Windows.Forms.ToolStrip
+    Friend WithEvents lblTotalWord As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents timer1 As System.Windows.Forms.Timer
+    Friend WithEvents mnuEmpty As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuRemoveSelected As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator8 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuSave As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExitToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuAddFolder As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSelectProfile As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuMain As System.Windows.Forms.MenuStrip
+    Friend WithEvents HelpToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem3 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuActivate As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents AboutToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents profilethread As System.ComponentModel.BackgroundWorker
+    Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents BackgroundWorker1 As System.ComponentModel.BackgroundWorker
 
 End Class
