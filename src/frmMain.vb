@@ -92,4 +92,53 @@ Partial Class frmMain
         Next
     End Sub
 
+    Private Sub tlbSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tlbSave.Click, mnuSave.Click
+        If lstConatactDetails.Items.Count = 0 Then
+            MsgBox("There are no contacts to save.", MsgBoxStyle.Information, Me.Text)
+            Return
+        End If
+        Panel4.Visible = True
+    End Sub
+
+    'Writes one line a contact: the full name, then the numbers that the save options choose.
+    Private Sub btnSve_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnSve.Click
+        Dim numberColumns As New List(Of Integer)
+        If chkAllNum.Checked Then
+            numberColumns.AddRange({3, 4, 5, 6})
+        Else
+            If chkBusinessNum.Checked Then numberColumns.Add(3)
+            If chkHomeNum.Checked Then numberColumns.Add(5)
+        End If
+        If numberColumns.Count = 0 Then
+            MsgBox("Please choose what to save.", MsgBoxStyle.Exclamation, Me.Text)
+            Return
+        End If
+        Using dialog As New SaveFileDialog With {.Filter = "Text Files (*.txt)|*.txt", .FileName = "Contacts.txt"}
+            If dialog.ShowDialog() <> DialogResult.OK Then Return
+            Dim lines As New List(Of String)
+            For Each row As ListViewItem In lstConatactDetails.Items
+                lines.Add(String.Join(",", {row.Text}.Concat(numberColumns.Select(Function(i) row.SubItems(i).Text).Where(Function(number) number <> ""))))
+            Next
+            File.WriteAllLines(dialog.FileName, lines)
+            Panel4.Visible = False
+            MsgBox("The contact list is saved in " & dialog.FileName, MsgBoxStyle.Information, Me.Text)
+        End Using
+    End Sub
+
+    Private Sub btnCanse_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCanse.Click
+        Panel4.Visible = False
+    End Sub
+
+    Private Sub tlbRemoveSelected_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tlbRemoveSelected.Click, mnuRemoveSelected.Click
+        For Each row As ListViewItem In lstConatactDetails.SelectedItems.Cast(Of ListViewItem)().ToList()
+            row.Remove()
+        Next
+        ShowCount()
+    End Sub
+
+    Private Sub tlbEmptyList_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tlbEmptyList.Click, mnuEmpty.Click
+        lstConatactDetails.Items.Clear()
+        ShowCount()
+    End Sub
+
 End Class

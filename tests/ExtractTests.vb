@@ -10,13 +10,6 @@ Public Class ExtractTests
         WriteStore(Profiles, "Home.tsv", "FirstName|LastName|HomeTelephoneNumber", "Anna|Smith|030 333")
     End Sub
 
-    Private Sub Extract(ByVal window As MainWindow, ByVal profile As String)
-        UseProfiles(Profiles, profile)
-        window.Form.btnSelect.PerformClick()
-        window.Form.btnExtract.PerformClick()
-        window.WaitWhile(Function() window.Form.profilethread.IsBusy)
-    End Sub
-
     <Fact>
     Public Sub SelectProfileShowsTheChosenProfile()
         Using window As New MainWindow()
@@ -29,8 +22,8 @@ Public Class ExtractTests
     <Fact>
     Public Sub ExtractAddsTheContactsOfEachProfileToTheList()
         Using window As New MainWindow()
-            Extract(window, "Work")
-            Extract(window, "Home")
+            window.Extract(Profiles, "Work")
+            window.Extract(Profiles, "Home")
             Dim rows = window.Form.lstConatactDetails.Items.Cast(Of ListViewItem)().ToList()
             Assert.Equal({"Mr. John A. Carter", "Maria Lopez", "Anna Smith"}, rows.Select(Function(row) row.Text))
             Assert.Equal({"Carter Freight", "", "020 111", "", "", "", "", "", "", "", "", "", "Work"},
@@ -54,13 +47,13 @@ Public Class ExtractTests
             frm.chkCompany.Checked = False
             frm.chkMiddleName.Checked = False
             frm.checkBox5.Checked = False
-            Extract(window, "Work")
+            window.Extract(Profiles, "Work")
             Dim carter As ListViewItem = frm.lstConatactDetails.Items(0)
             Assert.Equal("John Carter", carter.Text)
             Assert.Equal({"", "Manager", "", "jcarter"}, {carter.SubItems(1).Text, carter.SubItems(2).Text, carter.SubItems(3).Text, carter.SubItems(9).Text})
             Assert.Equal({0, 120, 0, 120}, {frm.ColumnHeader2.Width, frm.ColumnHeader3.Width, frm.ColumnHeader4.Width, frm.ColumnHeader10.Width})
             frm.chkFullName.Checked = False
-            Extract(window, "Work")
+            window.Extract(Profiles, "Work")
             Assert.Equal("", frm.lstConatactDetails.Items(2).Text)
             Assert.Equal(0, frm.ColumnHeader1.Width)
         End Using

@@ -22,6 +22,14 @@ Friend Class MainWindow
         Next
     End Sub
 
+    'Selects the profile of the stand-in's profiles folder and extracts its contacts.
+    Public Sub Extract(ByVal profilesFolder As String, ByVal profile As String)
+        UseProfiles(profilesFolder, profile)
+        Form.btnSelect.PerformClick()
+        Form.btnExtract.PerformClick()
+        WaitWhile(Function() Form.profilethread.IsBusy)
+    End Sub
+
     Public Sub WaitWhile(ByVal busy As Func(Of Boolean))
         Dim deadline As Date = Date.Now.AddSeconds(20)
         While busy()
@@ -47,7 +55,7 @@ Friend Class MainWindow
                     dialog.Close()
                 Case "DialogForm"
                     Dim fileDialog As Object = Field(dialog, "owner")
-                    Dim fileName As String = Answers.Dequeue()
+                    Dim fileName As String = If(Answers.Count > 0, Answers.Dequeue(), Nothing)
                     If fileName Is Nothing Then
                         dialog.Close()
                     Else
@@ -56,7 +64,7 @@ Friend Class MainWindow
                     End If
                 Case Else
                     Messages.Add(dialog.Controls.OfType(Of Label)().First().Text)
-                    dialog.Controls.OfType(Of TextBox)().First().Text = Answers.Dequeue()
+                    dialog.Controls.OfType(Of TextBox)().First().Text = If(Answers.Count > 0, Answers.Dequeue(), "")
                     dialog.AcceptButton.PerformClick()
             End Select
         Next
