@@ -1215,6 +1215,9 @@ Partial Class frmMain
         Me.tableLayoutPanel1.TabIndex = 3
         'profilethread
         Me.profilethread.WorkerSupportsCancellation = True
+        'BackgroundWorker1
+        Me.BackgroundWorker1.WorkerReportsProgress = True
+        Me.BackgroundWorker1.WorkerSupportsCancellation = True
         'OpenFileDialog1
         Me.OpenFileDialog1.FileName = "OpenFileDialog1"
         'frmMain

@@ -141,4 +141,130 @@ Partial Class frmMain
         ShowCount()
     End Sub
 
+    'Every number read from the PST files (Sr. No., Numbers), and the text that NumberslistView shows only
+    'the numbers holding ("" shows them all).
+    Private ReadOnly PSTNumbers As New List(Of ListViewItem)
+    Private FilterText As String = ""
+
+    Private Sub btnPST_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnPST.Click
+        OpenFileDialog1.Filter = "Outlook Data Files (*.pst)|*.pst"
+        OpenFileDialog1.Multiselect = True
+        OpenFileDialog1.FileName = ""
+        If OpenFileDialog1.ShowDialog() <> DialogResult.OK Then Return
+        For Each pstFile As String In OpenFileDialog1.FileNames
+            TreeView1.Nodes.Add(pstFile)
+        Next
+        TabControl5.SelectedTab = TabPage6
+    End Sub
+
+    Private Sub btnStartPST_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnStartPST.Click
+        If TreeView1.Nodes.Count = 0 Then
+            MsgBox("Please add a .PST file first.", MsgBoxStyle.Exclamation, Me.Text)
+            Return
+        End If
+        btnStartPST.Visible = False
+        tabControl3.SelectedTab = TabPage7
+        BackgroundWorker1.RunWorkerAsync(TreeView1.Nodes.Cast(Of TreeNode)().Select(Function(node) node.Text).ToList())
+    End Sub
+
+    Private Sub btnStop_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnStop.Click
+        BackgroundWorker1.CancelAsync()
+    End Sub
+
+    'Opens each PST file in Outlook, reports its name, then the numbers of the contacts in all its folders.
+    Private Sub BackgroundWorker1_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
+        Dim ns As Object = CreateObject("Outlook.Application").GetNamespace("MAPI")
+        For Each pstFile As String In e.Argument
+            If BackgroundWorker1.CancellationPending Then
+                e.Cancel = True
+                Return
+            End If
+            BackgroundWorker1.ReportProgress(0, pstFile)
+            ns.AddStore(pstFile)
+            Dim store As Object = ns.Folders.GetLast()
+            Try
+                BackgroundWorker1.ReportProgress(0, FolderNumbers(store))
+            Finally
+                ns.RemoveStore(store)
+            End Try
+        Next
+    End Sub
+
+    'The phone and fax numbers of the contacts in the folder and its subfolders.
+    Private Function FolderNumbers(ByVal folder As Object) As List(Of String)
+        Dim numbers As New List(Of String)
+        For Each item As Object In folder.Items
+            For Each field As String In {"BusinessTelephoneNumber", "BusinessFaxNumber", "HomeTelephoneNumber", "HomeFaxNumber"}
+                Dim number As String = CallByName(item, field, CallType.Get)
+                If number <> "" Then numbers.Add(number)
+            Next
+        Next
+        For Each subfolder As Object In folder.Folders
+            numbers.AddRange(FolderNumbers(subfolder))
+        Next
+        Return numbers
+    End Function
+
+    Private Sub BackgroundWorker1_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
+        If TypeOf e.UserState Is String Then
+            lblStatus.Text = "Reading " & e.UserState
+            Return
+        End If
+        For Each number As String In e.UserState
+            Dim row As New ListViewItem(If(PSTNumbers.Count = 0, 1, CInt(PSTNumbers.Last().Text) + 1).ToString())
+            row.SubItems.Add(number)
+            PSTNumbers.Add(row)
+            If number.Contains(FilterText) Then NumberslistView.Items.Add(row)
+        Next
+    End Sub
+
+    Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
+        btnStartPST.Visible = True
+        If e.Error IsNot Nothing Then
+            lblStatus.Text = "Reading the PST files failed: " & e.Error.Message
+        Else
+            lblStatus.Text = If(e.Cancelled, "Stopped: ", "Done: ") & PSTNumbers.Count & " numbers."
+        End If
+    End Sub
+
+    Private Sub btnPSTSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnPSTSave.Click
+        If NumberslistView.Items.Count = 0 Then
+            MsgBox("There are no numbers to save.", MsgBoxStyle.Information, Me.Text)
+            Return
+        End If
+        Using dialog As New SaveFileDialog With {.Filter = "Text Files (*.txt)|*.txt", .FileName = "Numbers.txt"}
+            If dialog.ShowDialog() <> DialogResult.OK Then Return
+            File.WriteAllLines(dialog.FileName, NumberslistView.Items.Cast(Of ListViewItem)().Select(Function(row) row.SubItems(1).Text))
+            MsgBox("The numbers are saved in " & dialog.FileName, MsgBoxStyle.Information, Me.Text)
+        End Using
+    End Sub
+
+    Private Sub btnPSTRemove_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnPSTRemove.Click
+        For Each row As ListViewItem In NumberslistView.SelectedItems.Cast(Of ListViewItem)().ToList()
+            PSTNumbers.Remove(row)
+            row.Remove()
+        Next
+    End Sub
+
+    Private Sub btnPSTEmpty_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnPSTEmpty.Click
+        PSTNumbers.Clear()
+        NumberslistView.Items.Clear()
+    End Sub
+
+    Private Sub btnFilter_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnFilter.Click
+        Dim text As String = InputBox("Show only the numbers that hold:", "Filter")
+        If text <> "" Then ShowNumbers(text)
+    End Sub
+
+    Private Sub btnRemoveFilter_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnRemoveFilter.Click
+        ShowNumbers("")
+    End Sub
+
+    Private Sub ShowNumbers(ByVal filter As String)
+        FilterText = filter
+        NumberslistView.Items.Clear()
+        NumberslistView.Items.AddRange(PSTNumbers.Where(Function(row) row.SubItems(1).Text.Contains(filter)).ToArray())
+        btnRemoveFilter.Enabled = filter <> ""
+    End Sub
+
 End Class

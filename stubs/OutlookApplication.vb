@@ -41,10 +41,23 @@ Public Class OutlookNameSpace
         Return Folders(0).Folder("Contacts")
     End Function
 
+    'Opens a .pst file, a store file of the format above; its root folder is the last of Folders.
+    Public Sub AddStore(ByVal Store As Object)
+        Folders.Add(OutlookFolder.Load(CStr(Store), Path.GetFileNameWithoutExtension(CStr(Store))))
+    End Sub
+
+    Public Sub RemoveStore(ByVal Folder As OutlookFolder)
+        Folders.Remove(Folder)
+    End Sub
+
 End Class
 
 Public Class OutlookFolders
     Inherits List(Of OutlookFolder)
+
+    Public Function GetLast() As OutlookFolder
+        Return Me(Count - 1)
+    End Function
 
 End Class
 
