@@ -267,4 +267,34 @@ Partial Class frmMain
         btnRemoveFilter.Enabled = filter <> ""
     End Sub
 
+    Private Sub ToolStripMenuItem3_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripMenuItem3.Click
+        MsgBox("Outlook contacts:" & vbCrLf &
+               "1. Click Select Outlook Profile and choose a profile." & vbCrLf &
+               "2. Check the contact fields to extract." & vbCrLf &
+               "3. Click Start Extracting Contact." & vbCrLf &
+               "4. Click Save List and choose the numbers to save." & vbCrLf & vbCrLf &
+               "PST files:" & vbCrLf &
+               "1. Click Add .PST File and choose the files." & vbCrLf &
+               "2. Click Start to list their numbers on the PST File tab.", MsgBoxStyle.Information, "Help")
+    End Sub
+
+    Private Sub AboutToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles AboutToolStripMenuItem.Click
+        MsgBox(My.Application.Info.Title & vbCrLf & "Version " & My.Application.Info.Version.ToString(), MsgBoxStyle.Information, "About")
+    End Sub
+
+    Private Sub mnuActivate_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuActivate.Click
+        Dim key As String = InputBox("Enter your activation key:", "Activate").Trim()
+        If key = "" Then
+            MsgBox("Please enter an activation key.", MsgBoxStyle.Exclamation, Me.Text)
+        ElseIf New LicenceServer().Activate(key) Then
+            MsgBox("Thank you: the program is activated.", MsgBoxStyle.Information, Me.Text)
+        Else
+            MsgBox("The activation key was not accepted.", MsgBoxStyle.Exclamation, Me.Text)
+        End If
+    End Sub
+
+    Private Sub ExitToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ExitToolStripMenuItem.Click
+        Me.Close()
+    End Sub
+
 End Class
