@@ -5,7 +5,8 @@ Partial Class frmMain
     'The ContactItem properties read for each contact: the parts of the full name, then the fields of the
     'columns Company to Other address, in the order of lstConatactDetails' columns.
     Private ReadOnly NameParts As String() = {"Title", "FirstName", "MiddleName", "LastName"}
-    Private ReadOnly ContactFields As String() = {"CompanyName", "JobTitle", "BusinessTelephoneNumber", "BusinessFaxNumber", "HomeTelephoneNumber", "HomeFaxNumber", "Email1Address", "WebPage", "IMAddress", "BusinessAddress", "HomeAddress", "OtherAddress"}
+    Private ReadOnly PhoneFields As String() = {"BusinessTelephoneNumber", "BusinessFaxNumber", "HomeTelephoneNumber", "HomeFaxNumber"}
+    Private ReadOnly ContactFields As String() = {"CompanyName", "JobTitle"}.Concat(PhoneFields).Concat({"Email1Address", "WebPage", "IMAddress", "BusinessAddress", "HomeAddress", "OtherAddress"}).ToArray()
 
     Private oNS As Object
     Private ProfileName As String = ""
@@ -100,7 +101,18 @@ Partial Class frmMain
         Panel4.Visible = True
     End Sub
 
-    'Writes one line a contact: the full name, then the numbers that the save options choose.
+    'Asks for a text file, writes the lines to it and says where; False where the user cancels.
+    Private Function SaveLines(ByVal fileName As String, ByVal lines As IEnumerable(Of String), ByVal savedIn As String) As Boolean
+        Using dialog As New SaveFileDialog With {.Filter = "Text Files (*.txt)|*.txt", .FileName = fileName}
+            If dialog.ShowDialog() <> DialogResult.OK Then Return False
+            File.WriteAllLines(dialog.FileName, lines)
+            MsgBox(savedIn & dialog.FileName, MsgBoxStyle.Information, Me.Text)
+            Return True
+        End Using
+    End Function
+
+    'Writes one line a contact: the full name, then the numbers that the save options choose (columns 3 to
+    '6 hold the business phone, business fax, home phone and home fax).
     Private Sub btnSve_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnSve.Click
         Dim numberColumns As New List(Of Integer)
         If chkAllNum.Checked Then
@@ -113,16 +125,11 @@ Partial Class frmMain
             MsgBox("Please choose what to save.", MsgBoxStyle.Exclamation, Me.Text)
             Return
         End If
-        Using dialog As New SaveFileDialog With {.Filter = "Text Files (*.txt)|*.txt", .FileName = "Contacts.txt"}
-            If dialog.ShowDialog() <> DialogResult.OK Then Return
-            Dim lines As New List(Of String)
-            For Each row As ListViewItem In lstConatactDetails.Items
-                lines.Add(String.Join(",", {row.Text}.Concat(numberColumns.Select(Function(i) row.SubItems(i).Text).Where(Function(number) number <> ""))))
-            Next
-            File.WriteAllLines(dialog.FileName, lines)
-            Panel4.Visible = False
-            MsgBox("The contact list is saved in " & dialog.FileName, MsgBoxStyle.Information, Me.Text)
-        End Using
+        Dim lines As New List(Of String)
+        For Each row As ListViewItem In lstConatactDetails.Items
+            lines.Add(String.Join(",", {row.Text}.Concat(numberColumns.Select(Function(i) row.SubItems(i).Text).Where(Function(number) number <> ""))))
+        Next
+        If SaveLines("Contacts.txt", lines, "The contact list is saved in ") Then Panel4.Visible = False
     End Sub
 
     Private Sub btnCanse_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCanse.Click
@@ -194,7 +201,7 @@ Partial Class frmMain
     Private Function FolderNumbers(ByVal folder As Object) As List(Of String)
         Dim numbers As New List(Of String)
         For Each item As Object In folder.Items
-            For Each field As String In {"BusinessTelephoneNumber", "BusinessFaxNumber", "HomeTelephoneNumber", "HomeFaxNumber"}
+            For Each field As String In PhoneFields
                 Dim number As String = CallByName(item, field, CallType.Get)
                 If number <> "" Then numbers.Add(number)
             Next
@@ -232,11 +239,7 @@ Partial Class frmMain
             MsgBox("There are no numbers to save.", MsgBoxStyle.Information, Me.Text)
             Return
         End If
-        Using dialog As New SaveFileDialog With {.Filter = "Text Files (*.txt)|*.txt", .FileName = "Numbers.txt"}
-            If dialog.ShowDialog() <> DialogResult.OK Then Return
-            File.WriteAllLines(dialog.FileName, NumberslistView.Items.Cast(Of ListViewItem)().Select(Function(row) row.SubItems(1).Text))
-            MsgBox("The numbers are saved in " & dialog.FileName, MsgBoxStyle.Information, Me.Text)
-        End Using
+        SaveLines("Numbers.txt", NumberslistView.Items.Cast(Of ListViewItem)().Select(Function(row) row.SubItems(1).Text), "The numbers are saved in ")
     End Sub
 
     Private Sub btnPSTRemove_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnPSTRemove.Click
