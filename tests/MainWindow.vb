@@ -15,11 +15,9 @@ Friend Class MainWindow
         Watcher.Start()
     End Sub
 
-    'What the next InputBox or file dialog is answered with (a file dialog is cancelled with Nothing).
-    Public Sub Answer(ParamArray texts As String())
-        For Each text As String In texts
-            Answers.Enqueue(text)
-        Next
+    'What the next InputBox or file dialog is answered with; a file dialog with no answer is cancelled.
+    Public Sub Answer(ByVal text As String)
+        Answers.Enqueue(text)
     End Sub
 
     'Selects the profile of the stand-in's profiles folder and extracts its contacts.
@@ -41,10 +39,12 @@ Friend Class MainWindow
 
     Private Shared Function Field(ByVal owner As Object, ByVal name As String) As Object
         Dim type As Type = owner.GetType()
-        While type.GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) Is Nothing
+        Dim found As Reflection.FieldInfo = type.GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        While found Is Nothing
             type = type.BaseType
+            found = type.GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         End While
-        Return type.GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(owner)
+        Return found.GetValue(owner)
     End Function
 
     Private Sub Watcher_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Watcher.Tick
@@ -55,11 +55,10 @@ Friend Class MainWindow
                     dialog.Close()
                 Case "DialogForm"
                     Dim fileDialog As Object = Field(dialog, "owner")
-                    Dim fileName As String = If(Answers.Count > 0, Answers.Dequeue(), Nothing)
-                    If fileName Is Nothing Then
+                    If Answers.Count = 0 Then
                         dialog.Close()
                     Else
-                        CType(Field(fileDialog, "fileNameComboBox"), ComboBox).Text = fileName
+                        CType(Field(fileDialog, "fileNameComboBox"), ComboBox).Text = Answers.Dequeue()
                         CType(Field(fileDialog, "openSaveButton"), Button).PerformClick()
                     End If
                 Case Else
