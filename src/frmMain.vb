@@ -101,11 +101,17 @@ Partial Class frmMain
         Panel4.Visible = True
     End Sub
 
-    'Asks for a text file, writes the lines to it and says where; False where the user cancels.
+    'Asks for a text file, writes the lines to it and says where; False where the user cancels or the file
+    'cannot be written.
     Private Function SaveLines(ByVal fileName As String, ByVal lines As IEnumerable(Of String), ByVal savedIn As String) As Boolean
         Using dialog As New SaveFileDialog With {.Filter = "Text Files (*.txt)|*.txt", .FileName = fileName}
             If dialog.ShowDialog() <> DialogResult.OK Then Return False
-            File.WriteAllLines(dialog.FileName, lines)
+            Try
+                File.WriteAllLines(dialog.FileName, lines)
+            Catch ex As Exception
+                MsgBox(ex.Message, MsgBoxStyle.Exclamation, Me.Text)
+                Return False
+            End Try
             MsgBox(savedIn & dialog.FileName, MsgBoxStyle.Information, Me.Text)
             Return True
         End Using

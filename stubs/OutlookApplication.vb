@@ -89,6 +89,7 @@ Public Class OutlookFolder
             Dim folder As OutlookFolder = root.Folder("Contacts")
             For i As Integer = 0 To Math.Min(header.Length, values.Length) - 1
                 If header(i) = "Folder" Then
+                    If values(i) = "" Then Continue For
                     folder = root
                     For Each part As String In values(i).Split("\"c)
                         folder = folder.Folder(part)

@@ -7,7 +7,7 @@ Public Class ExtractTests
                    "Title|FirstName|MiddleName|LastName|CompanyName|JobTitle|BusinessTelephoneNumber|HomeFaxNumber|IMAddress",
                    "Mr.|John|A.|Carter|Carter Freight|Manager|020 111|020 119|jcarter",
                    "|Maria||Lopez|Lopez Design|Designer|091 222||")
-        WriteStore(Profiles, "Home.tsv", "FirstName|LastName|HomeTelephoneNumber", "Anna|Smith|030 333")
+        WriteStore(Profiles, "Home.tsv", "Folder|FirstName|LastName|HomeTelephoneNumber", "|Anna|Smith|030 333")
     End Sub
 
     <Fact>
